@@ -27,7 +27,7 @@ http {
     }
 }
 CONF
-trap 'kill $(jobs -p) 2>/dev/null; rm -rf "$run"' EXIT
+trap 'kill $(jobs -p) 2>/dev/null; rm -rf "$run"; exit' EXIT INT TERM
 cd "$site"
 PATH="$OLDPWD/stubs:$PATH" MONO_IOMAP=all fastcgi-mono-server4 /applications=/:"$site" /socket=unix:"$run/fastcgi.sock" &
 nginx -p "$run" -c "$run/nginx.conf" -e "$run/error.log" &
