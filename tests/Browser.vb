@@ -86,6 +86,11 @@ Public Class Browser
         Return Tag(id).ContainsKey("disabled") OrElse Tag(id).ContainsValue("aspNetDisabled")
     End Function
 
+    ''' <summary>The text of the selected option of the select whose name ends with the control ID.</summary>
+    Public Function Selected(ByVal id As String) As String
+        Return Regex.Match(Html, "<select name=""[^""]*" & id & """(?:(?!</select>).)*<option selected=""selected""[^>]*>([^<]*)<", RegexOptions.Singleline).Groups(1).Value.Replace("&#39;", "'")
+    End Function
+
     ''' <summary>Runs SQL on the test site's database (SITE_DIR) with the sqlite3 shell and returns its output.</summary>
     Public Shared Function Sql(ByVal query As String) As String
         Dim start As New ProcessStartInfo("sqlite3", """" & Environment.GetEnvironmentVariable("SITE_DIR") & "/App_Data/polst.db"" """ & query & """")
