@@ -34,7 +34,7 @@
                 <asp:BoundColumn DataField="ParticipantID" HeaderText="Participant" />
                 <asp:TemplateColumn>
                     <ItemTemplate>
-                        <asp:ImageButton ID="btniDelete" runat="server" ImageUrl="~/Images/Delete.gif" AlternateText="Delete" ToolTip="Delete"
+                        <asp:ImageButton ID="btniDelete" runat="server" ImageUrl="~/Images/Delete.gif" Width="16" Height="16" AlternateText="Delete" ToolTip="Delete"
                             CommandArgument='<%# Eval("CallFormID") %>' OnClick="btniDelete_Click" CausesValidation="false"
                             OnClientClick="return confirm('Delete this call form?');" />
                     </ItemTemplate>

@@ -3,6 +3,7 @@
 <html>
 <head id="Head1" runat="server">
     <title>No Registrant Found Call Form</title>
+    <style type="text/css">.aspNetDisabled { pointer-events: none; color: gray; }</style>
     <script type="text/javascript">
         function CloseAndRebind(arg) {
             if (window.opener && window.opener.refreshGrid) window.opener.refreshGrid(arg);
@@ -33,15 +34,15 @@
             <tr><td>Hospital</td><td><asp:DropDownList ID="ddlHospital" runat="server" /></td></tr>
             <tr><td>Reason not found</td><td><asp:DropDownList ID="ddlNotFoundReason" runat="server" />
                 <asp:RangeValidator ID="rvNotFound" runat="server" ControlToValidate="ddlNotFoundReason" Type="Integer"
-                    MinimumValue="1" MaximumValue="2147483647" Text="*" ErrorMessage="Choose why no registrant was found." /></td></tr>
+                    MinimumValue="1" MaximumValue="2147483647" Text="*" EnableClientScript="false" ErrorMessage="Choose why no registrant was found." /></td></tr>
             <tr><td>Request reason</td><td><asp:DropDownList ID="ddlRequestReason" runat="server" />
                 <asp:RangeValidator ID="rvRequestReason" runat="server" ControlToValidate="ddlRequestReason" Type="Integer"
-                    MinimumValue="1" MaximumValue="2147483647" Text="*" ErrorMessage="Choose the reason of the request." /></td></tr>
+                    MinimumValue="1" MaximumValue="2147483647" Text="*" EnableClientScript="false" ErrorMessage="Choose the reason of the request." /></td></tr>
             <tr><td>Call taken by</td><td><asp:DropDownList ID="ddlTakenBy" runat="server" /></td></tr>
             <tr><td>Call recorded by</td><td><asp:DropDownList ID="ddlRecordedBy" runat="server" /></td></tr>
             <tr><td>Call taken at</td><td><asp:DropDownList ID="ddlCallTakenAt" runat="server" />
                 <asp:RangeValidator ID="RangeValidator2" runat="server" ControlToValidate="ddlCallTakenAt" Type="Integer"
-                    MinimumValue="1" MaximumValue="2147483647" Text="*" ErrorMessage="Choose the call station." /></td></tr>
+                    MinimumValue="1" MaximumValue="2147483647" Text="*" EnableClientScript="false" ErrorMessage="Choose the call station." /></td></tr>
             <tr><td>Notes</td><td><asp:TextBox ID="txtNote" runat="server" TextMode="MultiLine" Rows="4" Columns="50" />
                 <tblv:TextBoxLengthValidator ID="tblvNotes" runat="server" ControlToValidate="txtNote" MaximumLength="500"
                     Text="*" ErrorMessage="Notes may be at most 500 characters." /></td></tr>
