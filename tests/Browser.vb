@@ -83,7 +83,7 @@ Public Class Browser
     End Function
 
     Public Function Disabled(ByVal id As String) As Boolean
-        Return Tag(id).ContainsKey("disabled") OrElse Tag(id).ContainsValue("aspNetDisabled")
+        Return Regex.IsMatch(Regex.Match(Html, "<[^>]*id=""(?:\w+_)?" & id & """[^>]*>").Value, "disabled=|aspNetDisabled")
     End Function
 
     ''' <summary>The text of the selected option of the select whose name ends with the control ID.</summary>

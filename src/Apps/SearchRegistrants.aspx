@@ -19,9 +19,9 @@
         <asp:Button ID="btnNoRegistrantFound" runat="server" Text="No Registrant Found" CausesValidation="false"
             OnClick="btnCancelCall_Click" OnClientClick="NoRegistrantFound();" />
         <asp:Label ID="lblCurrentCall" runat="server" />
-        <asp:Label ID="lblMessage" runat="server" ForeColor="Red" Visible="false" />
         <asp:UpdatePanel ID="upd1" runat="server">
             <ContentTemplate>
+                <asp:Label ID="lblMessage" runat="server" ForeColor="Red" Visible="false" />
                 <asp:Panel ID="pnlSearch" runat="server">
                     <table>
                         <tr><td>Last name</td><td><telerik:RadComboBox ID="rcbLastName" runat="server" /></td></tr>
