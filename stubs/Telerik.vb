@@ -111,6 +111,7 @@ Namespace Telerik.Web.UI
 
         Protected Overrides Sub OnPreRender(ByVal e As EventArgs)
             MyBase.OnPreRender(e)
+            ' RadComboBox_Request gathers the form's fields anew, so that the callback posts what was typed.
             Page.ClientScript.RegisterClientScriptBlock(GetType(RadComboBox), "RadComboBox", _
                 "function RadComboBox_Request(input, more) { var list = document.getElementById(input.id + '_items');" & _
                 " if (!more) list.innerHTML = ''; __theFormPostData = ''; __theFormPostCollection = []; WebForm_InitCallback();" & _
@@ -120,17 +121,17 @@ Namespace Telerik.Web.UI
                 " document.getElementById(id + '_message').innerHTML = lines[0]; }", True)
             Attributes("list") = ClientID & "_items"
             Attributes("autocomplete") = "off"
-            Attributes("onkeyup") = Request(False)
+            Attributes("onkeyup") = CallbackScript(False)
         End Sub
 
-        Private Function Request(ByVal more As Boolean) As String
+        Private Function CallbackScript(ByVal more As Boolean) As String
             Return Page.ClientScript.GetCallbackEventReference(Me, "RadComboBox_Request(document.getElementById('" & ClientID & "'), " & more.ToString().ToLower() & ")", _
                                                               "RadComboBox_Show", "'" & ClientID & "'")
         End Function
 
         Protected Overrides Sub Render(ByVal writer As HtmlTextWriter)
             MyBase.Render(writer)
-            writer.Write("<datalist id=""{0}_items""></datalist> <a href=""#"" onclick=""{1}; return false;"">more</a> <span id=""{0}_message""></span>", ClientID, Request(True))
+            writer.Write("<datalist id=""{0}_items""></datalist> <a href=""#"" onclick=""{1}; return false;"">more</a> <span id=""{0}_message""></span>", ClientID, CallbackScript(True))
         End Sub
     End Class
 
