@@ -40,6 +40,19 @@ Public Class SearchRegistrantsTests
         Assert.NotEqual(history, Browser.Sql("SELECT SearchHistoryID FROM callform WHERE CallFormID = " & id))
     End Sub
 
+    <Fact>
+    Public Sub AnApproximateAgeMatchesBirthYearsInAThreeYearWindow()
+        Dim b As New Browser()
+        b.BeginCall()
+        ' John Smith was born in 1950 and Mary Smith in 1948.
+        b.Post("txtAge", CStr(Date.Today.Year - 1950), "btnSearch", "Search")
+        Assert.Equal("1 Matches", b.Text("lblMatches"))
+        Assert.Contains("PolstFormView(1)", b.Html)
+        b.Post("txtAge", CStr(Date.Today.Year - 1947), "btnSearch", "Search")
+        Assert.Contains("PolstFormView(2)", b.Html)
+        Assert.DoesNotContain("PolstFormView(1)", b.Html)
+    End Sub
+
     <Theory>
     <InlineData("txtAge", "abc", "Age must be")>
     <InlineData("txtSSN", "12345", "SSN must be")>
