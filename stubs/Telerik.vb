@@ -117,7 +117,7 @@ Namespace Telerik.Web.UI
                 " if (!more) list.innerHTML = ''; __theFormPostData = ''; __theFormPostCollection = []; WebForm_InitCallback();" & _
                 " return list.options.length + '|' + input.value; }" & vbLf & _
                 "function RadComboBox_Show(result, id) { var lines = result.split('\n'), list = document.getElementById(id + '_items');" & _
-                " for (var i = 1; i < lines.length; i++) { var option = document.createElement('option'); option.value = lines[i]; list.appendChild(option); }" & _
+                " for (var i = 1; i < lines.length; i++) if (lines[i]) { var option = document.createElement('option'); option.value = lines[i]; list.appendChild(option); }" & _
                 " document.getElementById(id + '_message').innerHTML = lines[0]; }", True)
             Attributes("list") = ClientID & "_items"
             Attributes("autocomplete") = "off"
