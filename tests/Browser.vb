@@ -77,13 +77,17 @@ Public Class Browser
         Return Regex.Match(Html, "id=""(?:\w+_)?" & id & """[^>]*>(.*?)</", RegexOptions.Singleline).Groups(1).Value
     End Function
 
-    ''' <summary>The attributes of the element whose ID ends with the control ID.</summary>
+    ''' <summary>The opening tag of the element whose ID ends with the control ID.</summary>
+    Private Function Element(ByVal id As String) As String
+        Return Regex.Match(Html, "<[^>]*id=""(?:\w+_)?" & id & """[^>]*>").Value
+    End Function
+
     Public Function Tag(ByVal id As String) As Dictionary(Of String, String)
-        Return Attributes(Regex.Match(Html, "<[^>]*id=""(?:\w+_)?" & id & """[^>]*>").Value)
+        Return Attributes(Element(id))
     End Function
 
     Public Function Disabled(ByVal id As String) As Boolean
-        Return Regex.IsMatch(Regex.Match(Html, "<[^>]*id=""(?:\w+_)?" & id & """[^>]*>").Value, "disabled=|aspNetDisabled")
+        Return Regex.IsMatch(Element(id), "disabled=|aspNetDisabled")
     End Function
 
     ''' <summary>The text of the selected option of the select whose name ends with the control ID.</summary>
