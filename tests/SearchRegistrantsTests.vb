@@ -105,6 +105,13 @@ Public Class SearchRegistrantsTests
     Public Sub CancelCallEndsTheCallAndResetsThePage()
         Dim b As New Browser()
         Dim id As String = b.BeginCall()
+        ' Another user who posts this call's ID neither links a search to it nor cancels it.
+        Dim other As New Browser()
+        other.BeginCall("carol")
+        other.Post("txtCallFormID", id, "rcbLastName", "Smith", "btnSearch", "Search")
+        Assert.Equal("Error: Call form " & id & " was not taken by you.", other.Text("lblMessage"))
+        other.Post("txtCallFormID", id, "btnCancelCall", "Cancel Call")
+        Assert.Equal("-1|", Browser.Sql("SELECT SearchHistoryID, SearchEndedAt FROM callform WHERE CallFormID = " & id))
         b.Post("rcbLastName", "Smith", "btnCancelCall", "Cancel Call")
         Assert.Equal("-1", b.Tag("txtCallFormID")("value"))
         Assert.NotEmpty(Browser.Sql("SELECT SearchEndedAt FROM callform WHERE CallFormID = " & id))

@@ -70,11 +70,16 @@ Public Class Apps_SearchRegistrants
 
     ''' <summary>
     ''' The call form ID lives in a hidden input, so the browser posts it back with every request.
-    ''' -1 means no call is active. The getter throws if the field does not hold an integer.
+    ''' -1 means no call is active. The getter throws if the field does not hold an integer, or
+    ''' names a call that the signed-in user did not take, since the browser can post any ID.
     ''' </summary>
     Protected Property CallFormID() As Integer
         Get
-            Return CType(txtCallFormID.Value, Integer)
+            Dim id As Integer = CType(txtCallFormID.Value, Integer)
+            If id <> -1 AndAlso New CallFormProvider().GetCallForm(id).CallTakenBy.UserID <> SessionVars.CurrentUser.UserID Then
+                Throw New InvalidOperationException("Call form " & id & " was not taken by you.")
+            End If
+            Return id
         End Get
         Set(ByVal Value As Integer)
             txtCallFormID.Value = CType(Value, String)
