@@ -83,7 +83,7 @@ Partial Class Apps_Search_CallForms
         Return outHTML
     End Function
     Protected Sub btniDelete_Click(sender As Object, e As ImageClickEventArgs)
-        Dim btn As ImageButton = (CType(sender, ImageButton))
+        Dim btn As ImageButton = CType(sender, ImageButton)
 
         Dim cfp As New CallFormProvider
         ' CInt throws unless CommandArgument holds an integer.

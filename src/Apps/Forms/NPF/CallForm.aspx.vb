@@ -111,12 +111,12 @@ Public Class Apps_Forms_NPF_CallForm
             li.Selected = True
         End If
 
-        li = ddlRecordedBy.Items.FindByValue(CType(_objCF.CallRecordedBy, AspnetUser).UserID.ToString())
+        li = ddlRecordedBy.Items.FindByValue(_objCF.CallRecordedBy.UserID.ToString())
         If Not li Is Nothing Then
             li.Selected = True
         End If
 
-        li = ddlTakenBy.Items.FindByValue(CType(_objCF.CallTakenBy, AspnetUser).UserID.ToString())
+        li = ddlTakenBy.Items.FindByValue(_objCF.CallTakenBy.UserID.ToString())
         If Not li Is Nothing Then
             li.Selected = True
         End If
@@ -144,7 +144,7 @@ Public Class Apps_Forms_NPF_CallForm
 
         Dim objUser As User = SessionVars.CurrentUser
 
-        If objUser.Role <> "admin" AndAlso objUser.UserID <> CType(_objCF.CallRecordedBy, AspnetUser).UserID AndAlso objUser.UserID <> CType(_objCF.CallTakenBy, AspnetUser).UserID Then
+        If objUser.Role <> "admin" AndAlso objUser.UserID <> _objCF.CallRecordedBy.UserID AndAlso objUser.UserID <> _objCF.CallTakenBy.UserID Then
             btnlDelete.Enabled = False
             btnSubmit.Enabled = False
         End If
@@ -207,24 +207,24 @@ Public Class Apps_Forms_NPF_CallForm
 
         'always put the 'NA' fields in there - I need to called via find because sometimes it gets added during the filtering 
         'leading to duplciates
-        ddlMedicUnit.Items.Insert(0, New ListItem("", CInt(-1)))
-        ddlHospital.Items.Insert(0, New ListItem("", CInt(-1)))
-        ddlNotFoundReason.Items.Insert(0, New ListItem("", CInt(-1)))
-        ddlCallTakenAt.Items.Insert(0, New ListItem("", CInt(-1)))
+        ddlMedicUnit.Items.Insert(0, New ListItem("", -1))
+        ddlHospital.Items.Insert(0, New ListItem("", -1))
+        ddlNotFoundReason.Items.Insert(0, New ListItem("", -1))
+        ddlCallTakenAt.Items.Insert(0, New ListItem("", -1))
 
         'set the defaults.....
         If Not _blnEdit Then
 
-            ddlRequestReason.Items.Insert(0, New ListItem("", CInt(-1)))
+            ddlRequestReason.Items.Insert(0, New ListItem("", -1))
             rtpSearchBegan.SelectedDate = _objCF.SearchStartedAt
             rtpSearchEnded.SelectedDate = DateTime.Now
             Dim li As ListItem
-            li = ddlRecordedBy.Items.FindByValue(CType(_objCF.CallTakenBy, AspnetUser).UserID.ToString())
+            li = ddlRecordedBy.Items.FindByValue(_objCF.CallTakenBy.UserID.ToString())
             If Not li Is Nothing Then
                 li.Selected = True
             End If
 
-            li = ddlTakenBy.Items.FindByValue(CType(_objCF.CallTakenBy, AspnetUser).UserID.ToString())
+            li = ddlTakenBy.Items.FindByValue(_objCF.CallTakenBy.UserID.ToString())
             If Not li Is Nothing Then
                 li.Selected = True
             End If
