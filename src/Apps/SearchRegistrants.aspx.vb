@@ -146,10 +146,10 @@ Public Class Apps_SearchRegistrants
         If DOB Is Nothing Then
             result = String.Empty
         Else
-            Dim provparticipant As New ParticipantProvider
+            Dim provParticipant As New ParticipantProvider
             ' DOB must be Nothing or convertible to a Date. DBNull is not caught by the check
             ' above and makes CDate throw.
-            result = CStr(provparticipant.ExactAge(CDate(DOB)))
+            result = CStr(provParticipant.ExactAge(CDate(DOB)))
         End If
 
         Return result
@@ -190,14 +190,13 @@ Public Class Apps_SearchRegistrants
             pnlGrid.Visible = True
 
             Dim provParticipant As New ParticipantProvider()
-            Dim _user As Polst.Model.User = SessionVars.CurrentUser
             ' Argument order follows the provider's signature: County comes before State here.
             Dim results As ParticipantSearchResults = provParticipant.SearchParticipants(searchFields.LastName, searchFields.FirstName, searchFields.MiddleName, _
                                                                                          searchFields.RegistryID, _
                                                                                          searchFields.BirthMonth, searchFields.BirthDay, searchFields.BirthYear, _
                                                                                          searchFields.ApproxAge, searchFields.SSN, searchFields.GenderID, _
                                                                                          searchFields.Address, searchFields.City, _
-                                                                                         searchFields.County, searchFields.State, searchFields.Zip, _user)
+                                                                                         searchFields.County, searchFields.State, searchFields.Zip, SessionVars.CurrentUser)
 
             RadGrid1.DataSource = results.Results
             RadGrid1.DataBind()
@@ -380,7 +379,7 @@ Public Class Apps_SearchRegistrants
     Protected Sub btnCancelCall_Click(ByVal sender As Object, ByVal e As System.EventArgs) Handles btnCancelCall.Click
         If Me.CallFormID <> -1 Then
             ' Keeps the cancelled call's ID available after CallFormID is reset to -1.
-            txtNPFCallFormID.Value = CType((Me.CallFormID), String)
+            txtNPFCallFormID.Value = CType(Me.CallFormID, String)
 
             Dim provCallForm As New CallFormProvider()
             Dim call_form As CallForm = provCallForm.GetCallForm(Me.CallFormID)
